@@ -13,7 +13,7 @@ Imports PacketClassification.Lazy
 
 
 Namespace MIVORO
-Module MIVORO
+Partial Module MIVORO
     Private Metered_RR As New RedundacyRemoval(Of Object)(New ObjComp)
 
     ''' <summary>
@@ -519,7 +519,7 @@ Module MIVORO
         ''' diagram, and False when every segment matches. Both diagrams use the same bounds and
         ''' permutation, and rules are fed in list order.
         ''' </summary>
-        Public Shared Function Verify(First As List(Of KeyValuePair(Of List(Of IInterval), Rule)), Second As List(Of KeyValuePair(Of List(Of IInterval), Rule)), Permutation As List(Of Integer), Bounds As List(Of IInterval)) As Boolean
+        Public Shared Function Semantics(First As List(Of KeyValuePair(Of List(Of IInterval), Rule)), Second As List(Of KeyValuePair(Of List(Of IInterval), Rule)), Permutation As List(Of Integer), Bounds As List(Of IInterval)) As Boolean
             Dim A As New SingleMatchFDD(Of Rule)(Bounds, Permutation, New SingleMatch(Of Rule).Comp(Of Rule.SingleMatchComp))
             Dim B As New SingleMatchFDD(Of Rule)(Bounds, Permutation, New SingleMatch(Of Rule).Comp(Of Rule.SingleMatchComp))
             For Each R In First
@@ -585,7 +585,7 @@ Module MIVORO
             Dim Remap As Boolean = False
             If Parse.TryGetValue("remapd", m) Then Remap = Boolean.Parse(m)
             For Each classi In Input
-                RemapDecisions(classi)
+                If Remap Then RemapDecisions(classi)
             Next
             ' Go runs only when at least one classifier was loaded.
             If Input.Count > 0 Then

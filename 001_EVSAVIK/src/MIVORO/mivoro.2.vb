@@ -767,7 +767,7 @@ Partial Module MIVORO
                     End If
 
                     If str.ToLower = "true" Then
-                        If Not Verify.Semantics(Item.Rules, Output, Permutation2, Item.Bounds) Then
+                        If Verify.Semantics(Item.Rules, Output, Permutation2, Item.Bounds) Then
                             Console.Error.WriteLine("RR is broken.")
                         End If
                     End If
@@ -1775,7 +1775,7 @@ Partial Module MIVORO
             Next
             Output = Output2
             Output_Dict.Add("Rules.original", Item.Rules.Count)
-            Output_Dict.Add("Rules.expanded", Item.Rules.Count)
+            Output_Dict.Add("Rules.expanded", Output2.Count)
             Return Output_Dict
         End Function
 
