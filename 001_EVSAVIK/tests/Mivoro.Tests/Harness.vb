@@ -1,3 +1,7 @@
+' Harness.Run swaps the console's writers for the whole process, so test classes must not run
+' at the same time.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Runs mivoro's Main in a fresh folder and evaluates classifiers packet by packet.
 ''' </summary>

@@ -1,10 +1,6 @@
 Imports PacketClassification.Lists.Commons
 Imports Rule = ClassifierLoader.Commons.Rule
 
-' Harness.Run swaps the console's writers for the whole process, so test classes must not run
-' at the same time.
-<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
-
 Public Class RedundancyTests
     Private Shared Function Key(ParamArray Bounds() As ULong) As List(Of IInterval)
         Dim Result As New List(Of IInterval)
