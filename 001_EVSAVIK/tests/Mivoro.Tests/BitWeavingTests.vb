@@ -1,4 +1,21 @@
 Public Class BitWeavingTests
+    <Fact>
+    Public Sub BitSwapClusterWritesATernaryClassifierThatDecidesLikeItsInput()
+        Dim H As New Harness
+        H.Write("acl.txt", "sip,dport", "0:15,0:15", "1:6,3:12,1", "0:3,0:15,2", "8:15,4:4,1")
+        H.Write("empty.txt", "sip", "0:15")
+        H.Run("BitSwapCluster", "file=@/acl.txt", "output=true", "results=@/out", "stats=@/s.csv", "tolorance=3")
+        Dim Row = H.Stats.Single
+        Assert.Equal({"18", "1", "16"}, {Row("Rules.Expanded"), Row("PartialFirewalls"), Row("Rules.RR.SwappedAndClustered.RR")})
+        Dim Input = H.Load("acl.txt"), Patterns = H.LoadTernary("out/acl.bitweaving.txt")
+        Assert.Equal(16, Patterns.Count)
+        For Each Packet In Harness.Packets(Input.Bounds)
+            Assert.Equal(Harness.Decide(Input, Packet), Harness.DecideTernary(Patterns, Packet))
+        Next
+        H.Run("BitSwapCluster", "file=@/empty.txt", "stats=@/s.csv")
+        Assert.Equal("0", H.Stats.Single()("Rules.SwappedAndClustered"))
+    End Sub
+
     Private Shared Function Rules(Of T)(ParamArray Items() As Object) As List(Of KeyValuePair(Of TCAM256, T))
         Return Enumerable.Range(0, Items.Length \ 2).Select(Function(I) New KeyValuePair(Of TCAM256, T)(New TCAM256(CStr(Items(2 * I))), CType(Items(2 * I + 1), T))).ToList
     End Function
