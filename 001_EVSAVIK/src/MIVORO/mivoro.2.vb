@@ -1637,7 +1637,6 @@ Partial Module MIVORO
             End If
 
             'Initialize the output register
-            Dim Output_Classifier As List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)) = Nothing
             ' A single-field order (index 0) matches the one-column "tcam" schema used when
             ' writing.
             Dim Output_Expand As New List(Of Integer)
@@ -1645,6 +1644,7 @@ Partial Module MIVORO
 
             'Iterate over the classifiers
             For Each Item As ClassifierLoader.Commons.Classifier In Input
+                Dim Output_Classifier As List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)) = Nothing
                 For Each Permutation2 As List(Of Integer) In Get_Permutations(Parse, Item)
                     'Compress Classifier
                     Dim Output2 As New List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule))
@@ -1833,12 +1833,12 @@ Partial Module MIVORO
             End If
 
             'Initialize the output register
-            Dim Output_Classifier As List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)) = Nothing
             Dim Output_Expand As New List(Of Integer)
             Output_Expand.Add(0)
 
             'Iterate over the classifiers
             For Each Item As ClassifierLoader.Commons.Classifier In Input
+                Dim Output_Classifier As List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)) = Nothing
                 For Each Permutation2 As List(Of Integer) In Get_Permutations(Parse, Item)
                     'Compress Classifier
                     Dim Output2 As New List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule))

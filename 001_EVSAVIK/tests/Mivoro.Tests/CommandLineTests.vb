@@ -25,8 +25,11 @@ Public Class CommandLineTests
     Public Sub DirectExpansionWritesThePrefixPatternsInRuleOrder()
         Dim H As New Harness
         H.Write("acl.txt", "sip,dport", "0:255,0:65535", "0:255,1:2,7", "0:4294967295,0:65535,3")
-        H.Run("DE", "file=@/acl.txt", "output=true", "results=@/out", "stats=@/s.csv")
-        Dim Row = H.Stats.Single
+        H.Write("b.txt", "sip", "0:255", "0:255,9")
+        ' Each classifier of a folder gets its own output, however small another's is.
+        H.Run("DE", "directory=@", "output=true", "results=@/out", "stats=@/s.csv")
+        Assert.Equal("9", H.LoadTernary("out/b.de.txt").Single.Value.ToString)
+        Dim Row = H.Stats.Single(Function(R) R("Classifier").EndsWith("acl.txt"))
         Assert.Equal("2", Row("Rules.original"))
         Assert.Equal("3", Row("Rules.expanded"))
         Dim Patterns = H.LoadTernary("out/acl.de.txt")
