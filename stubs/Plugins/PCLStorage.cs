@@ -1,0 +1,86 @@
+// Stands for PCLStorage: the app's local storage, as real files in the folder that the environment
+// variable EVSAVIK_STORAGE names (when unset, EVSAVIK-storage in the temp folder).
+using System;
+using System.IO;
+using System.Threading.Tasks;
+
+namespace PCLStorage
+{
+    public enum CreationCollisionOption { GenerateUniqueName, ReplaceExisting, FailIfExists, OpenIfExists }
+
+    public interface IFileSystem { IFolder LocalStorage { get; } }
+
+    public interface IFolder
+    {
+        Task<IFile> GetFileAsync(string name);
+        Task<IFolder> GetFolderAsync(string name);
+        Task<IFile> CreateFileAsync(string desiredName, CreationCollisionOption option);
+        Task<IFolder> CreateFolderAsync(string desiredName, CreationCollisionOption option);
+    }
+
+    public interface IFile
+    {
+        Task<string> ReadAllTextAsync();
+        Task WriteAllTextAsync(string contents);
+    }
+
+    public class FileSystem : IFileSystem
+    {
+        public static IFileSystem Current { get; } = new FileSystem();
+
+        public IFolder LocalStorage
+        {
+            get
+            {
+                string path = Environment.GetEnvironmentVariable("EVSAVIK_STORAGE");
+                if (string.IsNullOrEmpty(path)) path = Path.Combine(Path.GetTempPath(), "EVSAVIK-storage");
+                Directory.CreateDirectory(path);
+                return new Folder(path);
+            }
+        }
+    }
+
+    class Folder : IFolder
+    {
+        readonly string path;
+        public Folder(string path) { this.path = path; }
+
+        public Task<IFile> GetFileAsync(string name)
+        {
+            string p = Path.Combine(path, name);
+            if (!File.Exists(p)) throw new FileNotFoundException("No file " + name, p);
+            return Task.FromResult<IFile>(new StoredFile(p));
+        }
+
+        public Task<IFolder> GetFolderAsync(string name)
+        {
+            string p = Path.Combine(path, name);
+            if (!Directory.Exists(p)) throw new DirectoryNotFoundException("No folder " + name);
+            return Task.FromResult<IFolder>(new Folder(p));
+        }
+
+        public Task<IFile> CreateFileAsync(string desiredName, CreationCollisionOption option)
+        {
+            string p = Path.Combine(path, desiredName);
+            if (File.Exists(p) && option == CreationCollisionOption.FailIfExists) throw new IOException(desiredName + " exists");
+            if (!File.Exists(p) || option == CreationCollisionOption.ReplaceExisting) File.WriteAllText(p, "");
+            return Task.FromResult<IFile>(new StoredFile(p));
+        }
+
+        public Task<IFolder> CreateFolderAsync(string desiredName, CreationCollisionOption option)
+        {
+            string p = Path.Combine(path, desiredName);
+            if (Directory.Exists(p) && option == CreationCollisionOption.FailIfExists) throw new IOException(desiredName + " exists");
+            Directory.CreateDirectory(p);
+            return Task.FromResult<IFolder>(new Folder(p));
+        }
+    }
+
+    class StoredFile : IFile
+    {
+        readonly string path;
+        public StoredFile(string path) { this.path = path; }
+        public Task<string> ReadAllTextAsync() => Task.FromResult(File.ReadAllText(path));
+        public Task WriteAllTextAsync(string contents) { File.WriteAllText(path, contents); return Task.CompletedTask; }
+    }
+}
