@@ -26,7 +26,7 @@ namespace EVSAVIK
         public static async void UpdateAppAlert(string AppVersion,string surl)
         {
             DefineClass.CheckAppVersionTime = DateTime.Now;
-            string sjs = "var CheckAppVersionTime='" + DefineClass.CheckAppVersionTime.ToString("yyyy-MM-dd hh:mm:ss") + "';";
+            string sjs = "var CheckAppVersionTime='" + DefineClass.CheckAppVersionTime.ToString("yyyy-MM-dd HH:mm:ss") + "';";
            await  DefineClass.ActiveWeb.InjectJavascriptAsync(sjs);
            bool ret= await DefineClass.appMainPage.DisplayAlert("新版APP提示", "已检测有新版的APP版本：[" + AppVersion + "]，是否进行升级？", "是", "否");
             if (ret)
@@ -130,6 +130,7 @@ namespace EVSAVIK
                 if (IsNew != 0)
                 {
                     TI.NewImage = "dot.png";
+                    TI.IsNew = true;
                 }
                 else
                 {
@@ -304,13 +305,8 @@ namespace EVSAVIK
             foreach (string A in sArgs)
             {
                 if (string.IsNullOrEmpty(A)) continue;
-                double a = 0;
-                if (double.TryParse(A, out a))
-                {
-                    objectList.Add((object)a);
-                }
-                else
-                { objectList.Add((object)A); }
+                // Kept as text: RunMethod makes numbers of the arguments that number parameters take.
+                objectList.Add((object)A);
             }
             if (o == null)
             { o = new ActionClass(); ; }

@@ -72,9 +72,12 @@ namespace EVSAVIK
             }
         }
 
-        protected override void OnStart()
+        protected override async void OnStart()
 		{
-			// Handle when your app starts
+			// Login and SaveLogin read Config.xml from local storage: the shipped default goes there
+			// the first time, and WriteTextFile keeps a file that is already there.
+			using (var r = new System.IO.StreamReader(typeof(App).Assembly.GetManifestResourceStream("Config.xml")))
+				await PublicClass.WriteTextFile("Config.xml", r.ReadToEnd());
 		}
 
 		protected override void OnSleep()

@@ -91,7 +91,7 @@ namespace EVSAVIK
                 {
                     TapGestureRecognizer tapGestureRecognizer = new TapGestureRecognizer
                     {
-                        Command = new Command(() => {  })
+                        Command = new Command(() => { ActiveWB.InjectJavascriptAsync(righPlanJSCode); })
                     };
                     this.slIcon.GestureRecognizers.Clear();
                     this.slIcon.GestureRecognizers.Add(tapGestureRecognizer);

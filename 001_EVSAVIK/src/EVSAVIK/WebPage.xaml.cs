@@ -58,10 +58,9 @@ namespace EVSAVIK
 
         public bool IsPushModal = true;
         /// <summary>
-        /// Starts at construction time, so a left tap within the first second after the page is
-        /// built is ignored as well.
+        /// Starts long past, so the first left tap always counts.
         /// </summary>
-        DateTime LeftImageJSCodeLastRunTime = DateTime.Now;
+        DateTime LeftImageJSCodeLastRunTime = DateTime.MinValue;
         String righImageJSCode = "";
         bool pullToRefreshIsOpened = true;
 
@@ -132,9 +131,7 @@ namespace EVSAVIK
 
             ActionClass.SetWBAction("GetVersion=");
 
-            // The "hh" pattern is a 12-hour clock with no AM/PM marker, so 09:00 and 21:00 give
-            // the same text.
-            string strCodeAdd = "var CheckAppVersionTime='" + DefineClass.CheckAppVersionTime.ToString("yyyy-MM-dd hh:mm:ss") + "';";
+            string strCodeAdd = "var CheckAppVersionTime='" + DefineClass.CheckAppVersionTime.ToString("yyyy-MM-dd HH:mm:ss") + "';";
             fWeb.InjectJavascriptAsync(strCodeAdd);
         }
 
@@ -258,6 +255,7 @@ namespace EVSAVIK
                         var tapGestureRecognizer = new TapGestureRecognizer();
                         tapGestureRecognizer.Command = new Command(() =>
                         {
+                            WB.InjectJavascriptAsync(righImageJSCode);
                         });
                         slRight.GestureRecognizers.Clear();
                         slRight.GestureRecognizers.Add(tapGestureRecognizer);
@@ -307,6 +305,7 @@ namespace EVSAVIK
                         var tapGestureRecognizer = new TapGestureRecognizer();
                         tapGestureRecognizer.Command = new Command(() =>
                         {
+                            WB.InjectJavascriptAsync(rightLabelJSCode);
                         });
                         slRight.GestureRecognizers.Clear();
                         slRight.GestureRecognizers.Add(tapGestureRecognizer);
