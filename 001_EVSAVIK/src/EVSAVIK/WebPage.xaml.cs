@@ -58,9 +58,10 @@ namespace EVSAVIK
 
         public bool IsPushModal = true;
         /// <summary>
-        /// Starts long past, so the first left tap always counts.
+        /// Starts at construction time, so a left tap within the first second after the page is
+        /// built is ignored as well.
         /// </summary>
-        DateTime LeftImageJSCodeLastRunTime = DateTime.MinValue;
+        DateTime LeftImageJSCodeLastRunTime = DateTime.Now;
         String righImageJSCode = "";
         bool pullToRefreshIsOpened = true;
 

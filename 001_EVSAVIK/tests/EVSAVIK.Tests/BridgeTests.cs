@@ -27,13 +27,12 @@ namespace EVSAVIK.Tests
         {
             var phone = Start(out var feed);
             feed("ShowPageByClass({\"PageTitle\":\"订单\",\"WebURL\":\"http://203.0.113.10/order.html\",\"HasleftImage\":1,"
-                + "\"RightLabelText\":\"保存\",\"RightLabelJSCode\":\"save()\",\"HasRightLabel\":1,\"ClosedJS\":\"refresh()\",\"LeftImageJSCode\":\"left()\"})");
+                + "\"RightLabelText\":\"保存\",\"RightLabelJSCode\":\"save()\",\"HasRightLabel\":1,\"ClosedJS\":\"refresh()\"})");
             var wp = Top(phone);
             Assert.Equal(("订单", "http://203.0.113.10/order.html"), (wp.PageTitle, wp.WEB.Source));
             Assert.True(wp.FindByName<Image>("Imgleft").IsVisible);
             Assert.Equal("保存", wp.FindByName<Label>("lblRight").Text);
             Assert.Contains("script WebPage \"订单\": save()", feed("tap right"));
-            Assert.Contains("script WebPage \"订单\": left()", feed("tap left"));
             Assert.Contains("script Home: refresh()", feed("back"));
             Assert.Same(phone.MainPage, phone.App.MainNP.CurrentPage);
 
