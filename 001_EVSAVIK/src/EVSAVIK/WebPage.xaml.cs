@@ -132,9 +132,7 @@ namespace EVSAVIK
 
             ActionClass.SetWBAction("GetVersion=");
 
-            // The "hh" pattern is a 12-hour clock with no AM/PM marker, so 09:00 and 21:00 give
-            // the same text.
-            string strCodeAdd = "var CheckAppVersionTime='" + DefineClass.CheckAppVersionTime.ToString("yyyy-MM-dd hh:mm:ss") + "';";
+            string strCodeAdd = "var CheckAppVersionTime='" + DefineClass.CheckAppVersionTime.ToString("yyyy-MM-dd HH:mm:ss") + "';";
             fWeb.InjectJavascriptAsync(strCodeAdd);
         }
 
@@ -258,6 +256,7 @@ namespace EVSAVIK
                         var tapGestureRecognizer = new TapGestureRecognizer();
                         tapGestureRecognizer.Command = new Command(() =>
                         {
+                            WB.InjectJavascriptAsync(righImageJSCode);
                         });
                         slRight.GestureRecognizers.Clear();
                         slRight.GestureRecognizers.Add(tapGestureRecognizer);
@@ -307,6 +306,7 @@ namespace EVSAVIK
                         var tapGestureRecognizer = new TapGestureRecognizer();
                         tapGestureRecognizer.Command = new Command(() =>
                         {
+                            WB.InjectJavascriptAsync(rightLabelJSCode);
                         });
                         slRight.GestureRecognizers.Clear();
                         slRight.GestureRecognizers.Add(tapGestureRecognizer);
