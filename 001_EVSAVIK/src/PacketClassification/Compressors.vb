@@ -78,7 +78,7 @@ Namespace PacketClassification.Lists.Commons
             Private Limit As Integer
             Private Reduce As Func(Of List(Of KeyValuePair(Of List(Of K), Object)), List(Of KeyValuePair(Of List(Of K), Object)))
             Private Lists As New Dictionary(Of Node, List(Of KeyValuePair(Of List(Of K), Object)))
-            Private Decided As New Dictionary(Of Node, Boolean)
+            Private Complete As New Dictionary(Of Node, Boolean)
 
             Public Sub New(Owner As SingleMatchFDD(Of T), Prefix As Func(Of Integer, Boolean), MakeKey As Func(Of FieldRule, K), Merge As Boolean, Limit As Integer, Reduce As Func(Of List(Of KeyValuePair(Of List(Of K), Object)), List(Of KeyValuePair(Of List(Of K), Object))))
                 Me.Owner = Owner
@@ -110,13 +110,13 @@ Namespace PacketClassification.Lists.Commons
             ''' </summary>
             Private Function Decides(Item As Node) As Boolean
                 Dim Result As Boolean
-                If Decided.TryGetValue(Item, Result) Then Return Result
+                If Complete.TryGetValue(Item, Result) Then Return Result
                 If Item.Edges.Count = 0 Then
                     Result = Item.Decision IsNot Nothing
                 Else
                     Result = Item.Edges.All(Function(E) Decides(E.Child))
                 End If
-                Decided.Add(Item, Result)
+                Complete.Add(Item, Result)
                 Return Result
             End Function
 
@@ -162,27 +162,18 @@ Namespace PacketClassification.Lists.Commons
                 Next
                 Dim Weights As List(Of Integer) = Blocks.Select(Function(B) B.Count).ToList
 
-                Dim Solution As New List(Of FieldRule)
+                ' A packet a child's block leaves undecided would fall through to a later block,
+                ' so the pieces of such a child get rules that no rule of another child touches.
+                Dim Open As List(Of Boolean) = Children.Select(Function(C) Not Decides(C)).ToList
+                Dim Solution As List(Of FieldRule)
                 If Prefix(Field) Then
                     Dim Universe As FieldRule = Whole(Field)
                     Pieces(0).Min = Universe.Min
                     Pieces(Pieces.Count - 1).Max = Universe.Max
-                    If Decides(Item) Then
-                        Solution = PrefixMinimum(Pieces, Weights, Universe.Pattern)
-                    Else
-                        For Each Piece As FieldRule In Pieces
-                            For Each Entry As LeftPrefixEntry In Algorithms.Range_To_LeftPrefixes_32(CUInt(Piece.Min), CUInt(Piece.Max))
-                                Solution.Add(FieldRule.FromPattern(Entry.ToString, Piece.Color))
-                            Next
-                        Next
-                    End If
+                    Solution = PrefixMinimum(Pieces, Weights, Open, Universe.Pattern)
                     If Merge Then Solution = BitMerge(Solution)
-                ElseIf Decides(Item) Then
-                    Solution = RangeMinimum(Pieces, Weights)
                 Else
-                    ' A packet a block leaves undecided would fall through to a later block, so
-                    ' where some packets stay undecided each piece gets a block of its own.
-                    Solution = Pieces
+                    Solution = RangeMinimum(Pieces, Weights, Open)
                 End If
 
                 If Reduce Is Nothing AndAlso Solution.Sum(Function(R) CLng(Weights(R.Color))) > Limit Then Return Nothing
@@ -202,11 +193,12 @@ Namespace PacketClassification.Lists.Commons
 
         ''' <summary>
         ''' The fewest weighted range rules, first match first, that give each of the consecutive
-        ''' pieces its color; a rule of color C weighs Weights(C). Painting the pieces with
-        ''' strokes, the last stroke on top: the bottom stroke at the first piece can start there
-        ''' and end at a later piece of its color, which splits the rest in two.
+        ''' pieces its color; a rule of color C weighs Weights(C), and a piece of an Open color
+        ''' is touched by no rule of another color. Painting the pieces with strokes, the last
+        ''' stroke on top: the bottom stroke at the first piece can start there and end at a later
+        ''' piece of its color, which splits the rest in two.
         ''' </summary>
-        Friend Shared Function RangeMinimum(Pieces As List(Of FieldRule), Weights As List(Of Integer)) As List(Of FieldRule)
+        Friend Shared Function RangeMinimum(Pieces As List(Of FieldRule), Weights As List(Of Integer), Open As List(Of Boolean)) As List(Of FieldRule)
             Dim Runs As New List(Of FieldRule)
             For Each Piece As FieldRule In Pieces
                 If Runs.Count > 0 AndAlso Runs.Last.Color = Piece.Color Then
@@ -224,6 +216,7 @@ Namespace PacketClassification.Lists.Commons
                     Cost(I, J) = Weights(Runs(I).Color) + Cost(I + 1, J)
                     Split(I, J) = -1
                     For M As Integer = I + 1 To J - 1
+                        If Open(Runs(M).Color) OrElse Open(Runs(I).Color) Then Exit For
                         If Runs(M).Color = Runs(I).Color AndAlso Cost(I + 1, M) + Cost(M, J) < Cost(I, J) Then
                             Cost(I, J) = Cost(I + 1, M) + Cost(M, J)
                             Split(I, J) = M
@@ -253,33 +246,41 @@ Namespace PacketClassification.Lists.Commons
 
         ''' <summary>
         ''' The fewest weighted prefix rules, first match first, that give each piece its color
-        ''' inside the Universe prefix.
+        ''' inside the Universe prefix; the pieces of an Open color get their prefix covers, which
+        ''' no rule of another color touches.
         ''' </summary>
-        Friend Shared Function PrefixMinimum(Pieces As List(Of FieldRule), Weights As List(Of Integer), Universe As String) As List(Of FieldRule)
+        Friend Shared Function PrefixMinimum(Pieces As List(Of FieldRule), Weights As List(Of Integer), Open As List(Of Boolean), Universe As String) As List(Of FieldRule)
+            ' The solver's highest color marks points that only the last rule may take, so the
+            ' pieces of open colors get it, and a catch-all of it ends the line.
+            Dim FallThrough As Integer = Weights.Count
             Dim Line As New Ternary_Projected_Line
+            Dim Covers As New List(Of FieldRule)
             For Each Piece As FieldRule In Pieces
                 For Each Entry As LeftPrefixEntry In Algorithms.Range_To_LeftPrefixes_32(CUInt(Piece.Min), CUInt(Piece.Max))
-                    Line.Add(New KeyValuePair(Of TCAM256, Integer)(New TCAM256(Entry), Piece.Color))
+                    If Open(Piece.Color) Then
+                        Covers.Add(FieldRule.FromPattern(Entry.ToString, Piece.Color))
+                        Line.Add(New KeyValuePair(Of TCAM256, Integer)(New TCAM256(Entry), FallThrough))
+                    Else
+                        Line.Add(New KeyValuePair(Of TCAM256, Integer)(New TCAM256(Entry), Piece.Color))
+                    End If
                 Next
             Next
+            Line.Add(New KeyValuePair(Of TCAM256, Integer)(New TCAM256(Universe), FallThrough))
             For Color As Integer = 0 To Weights.Count - 1
                 Line.Cost(Color) = Weights(Color)
             Next
-            ' The solver keeps the highest color for points that fall through, so a color above
-            ' the children, with no points, takes that part.
-            Dim Dummy As Integer = Weights.Count
-            Line.Cost(Dummy) = 0
             Dim Best As List(Of Universe1D.Rule) = Nothing
             Dim BestCost As Long = Long.MaxValue
             For Each Candidate As List(Of Universe1D.Rule) In Universe1D.Solver.MinimumRules(Line, New LeftPrefixEntry(Universe.TrimEnd("*"c), 32))
-                If Candidate Is Nothing OrElse Candidate.Any(Function(R) R.Color = Dummy) Then Continue For
-                Dim Total As Long = Candidate.Sum(Function(R) CLng(Weights(R.Color)))
+                Dim Total As Long = Candidate.Where(Function(R) R.Color <> FallThrough).Sum(Function(R) CLng(Weights(R.Color)))
                 If Total < BestCost Then
                     Best = Candidate
                     BestCost = Total
                 End If
             Next
-            Return Best.Select(Function(R) FieldRule.FromPattern(R.Entry.ToString, R.Color)).ToList
+            Dim Result As List(Of FieldRule) = Best.Where(Function(R) R.Color <> FallThrough).Select(Function(R) FieldRule.FromPattern(R.Entry.ToString, R.Color)).ToList
+            Result.AddRange(Covers)
+            Return Result
         End Function
 
         ''' <summary>
