@@ -171,7 +171,7 @@ Namespace PacketClassification.Lists.Commons
                     Pieces(0).Min = Universe.Min
                     Pieces(Pieces.Count - 1).Max = Universe.Max
                     Solution = PrefixMinimum(Pieces, Weights, Open, Universe.Pattern)
-                    If Merge Then Solution = BitMerge(Solution)
+                    If Merge Then Solution = TernaryClustering(Of Integer).Cluster(Solution.Select(Function(R) New KeyValuePair(Of TCAM256, Integer)(New TCAM256(R.Pattern), R.Color)).ToList, Collections.Generic.Comparer(Of Integer).Default).Select(Function(R) FieldRule.FromPattern(R.Key.ToString, R.Value)).ToList
                 Else
                     Solution = RangeMinimum(Pieces, Weights, Open)
                 End If
@@ -281,54 +281,6 @@ Namespace PacketClassification.Lists.Commons
             Dim Result As List(Of FieldRule) = Best.Where(Function(R) R.Color <> FallThrough).Select(Function(R) FieldRule.FromPattern(R.Entry.ToString, R.Color)).ToList
             Result.AddRange(Covers)
             Return Result
-        End Function
-
-        ''' <summary>
-        ''' Joins two patterns of one color that differ in one bit, in the earlier one's place,
-        ''' where no pattern of another color between them overlaps the join.
-        ''' </summary>
-        Friend Shared Function BitMerge(Rules As List(Of FieldRule)) As List(Of FieldRule)
-            Dim Result As New List(Of FieldRule)(Rules)
-            Dim Again As Boolean = True
-            While Again
-                Again = False
-                For I As Integer = 0 To Result.Count - 1
-                    For J As Integer = I + 1 To Result.Count - 1
-                        If Result(I).Color <> Result(J).Color Then Continue For
-                        Dim Joined As String = JoinBits(Result(I).Pattern, Result(J).Pattern)
-                        If Joined Is Nothing Then Continue For
-                        Dim Color As Integer = Result(I).Color
-                        If Result.Skip(I + 1).Take(J - I - 1).Any(Function(R) R.Color <> Color AndAlso Overlap(R.Pattern, Joined)) Then Continue For
-                        Result(I) = New FieldRule With {.Pattern = Joined, .Color = Color}
-                        Result.RemoveAt(J)
-                        Again = True
-                        Exit For
-                    Next
-                    If Again Then Exit For
-                Next
-            End While
-            Return Result
-        End Function
-
-        ''' <summary>
-        ''' The two patterns with their one differing bit made '*', or Nothing.
-        ''' </summary>
-        Private Shared Function JoinBits(A As String, B As String) As String
-            Dim At As Integer = -1
-            For I As Integer = 0 To A.Length - 1
-                If A(I) = B(I) Then Continue For
-                If At >= 0 OrElse A(I) = "*"c OrElse B(I) = "*"c Then Return Nothing
-                At = I
-            Next
-            If At < 0 Then Return Nothing
-            Return A.Substring(0, At) & "*" & A.Substring(At + 1)
-        End Function
-
-        Private Shared Function Overlap(A As String, B As String) As Boolean
-            For I As Integer = 0 To A.Length - 1
-                If A(I) <> B(I) AndAlso A(I) <> "*"c AndAlso B(I) <> "*"c Then Return False
-            Next
-            Return True
         End Function
     End Class
 End Namespace

@@ -28,10 +28,6 @@ Public Class CompressorTests
         Return Enumerable.Range(0, Colors.Length).Select(Function(I) New FieldRule With {.Min = CULng(2 * I), .Max = CULng(2 * I + 1), .Color = Colors(I)}).ToList
     End Function
 
-    Private Shared Function Merge(ParamArray Items() As Object) As IEnumerable(Of String)
-        Return SingleMatchFDD(Of Rule).BitMerge(Enumerable.Range(0, Items.Length \ 2).Select(Function(I) New FieldRule With {.Pattern = CStr(Items(2 * I)), .Color = CInt(Items(2 * I + 1))}).ToList).Select(Function(R) R.Pattern & ":" & R.Color)
-    End Function
-
     Private Shared Function IsPrefix(Range As IInterval) As Boolean
         Return Algorithms.Range_To_LeftPrefixes_32(CUInt(Range.Min), CUInt(Range.Max)).Count = 1
     End Function
@@ -144,12 +140,5 @@ Public Class CompressorTests
         Assert.Equal({"7-7:2", "0-7:" & Result.Rules(1).Value.Color, "0-7:" & (4 - Result.Rules(1).Value.Color)}, Result.Rules.Select(Function(R) R.Key(0).Min & "-" & R.Key(0).Max & ":" & R.Value.Color))
         Assert.Equal({4UL, 7UL}, {Result.Rules(1).Key(1).Max - Result.Rules(1).Key(1).Min + 1UL, Result.Rules(2).Key(1).Max})
         Harness.AssertSame(Input, Result)
-    End Sub
-
-    <Fact>
-    Public Sub BitMergingStopsAtARuleOfAnotherDecisionBetween()
-        ' 001 and 011 join as 0*1, which 0*1 of decision 1 between them would lose to.
-        Assert.Equal({"001:0", "0*1:1", "011:0", "***:1"}, Merge("001", 0, "0*1", 1, "011", 0, "***", 1))
-        Assert.Equal({"0*1:0", "1*1:1", "***:1"}, Merge("001", 0, "1*1", 1, "011", 0, "***", 1))
     End Sub
 End Class
