@@ -84,27 +84,25 @@ Namespace PacketClassification.Experimental
         End Function
 
         Public Shared Function BitSwap(Rules As List(Of KeyValuePair(Of TCAM256, T)), Order As List(Of Short)) As List(Of KeyValuePair(Of TCAM256, T))
-            Dim Result As New List(Of KeyValuePair(Of TCAM256, T))(Rules.Count)
-            For Each Item As KeyValuePair(Of TCAM256, T) In Rules
-                Dim Text As String = Item.Key.ToString
-                Dim Swapped(Order.Count - 1) As Char
-                For I As Integer = 0 To Order.Count - 1
-                    Swapped(I) = Text(Order(I))
-                Next
-                Result.Add(New KeyValuePair(Of TCAM256, T)(New TCAM256(New String(Swapped)), Item.Value))
-            Next
-            Return Result
+            Return Rearrange(Rules, Order, False)
         End Function
 
         Public Shared Function BitRevert(Rules As List(Of KeyValuePair(Of TCAM256, T)), Order As List(Of Short)) As List(Of KeyValuePair(Of TCAM256, T))
+            Return Rearrange(Rules, Order, True)
+        End Function
+
+        ''' <summary>
+        ''' Swapped position I holds original bit Order(I); Back moves the bits the other way.
+        ''' </summary>
+        Private Shared Function Rearrange(Rules As List(Of KeyValuePair(Of TCAM256, T)), Order As List(Of Short), Back As Boolean) As List(Of KeyValuePair(Of TCAM256, T))
             Dim Result As New List(Of KeyValuePair(Of TCAM256, T))(Rules.Count)
             For Each Item As KeyValuePair(Of TCAM256, T) In Rules
                 Dim Text As String = Item.Key.ToString
-                Dim Original(Order.Count - 1) As Char
+                Dim Moved(Order.Count - 1) As Char
                 For I As Integer = 0 To Order.Count - 1
-                    Original(Order(I)) = Text(I)
+                    If Back Then Moved(Order(I)) = Text(I) Else Moved(I) = Text(Order(I))
                 Next
-                Result.Add(New KeyValuePair(Of TCAM256, T)(New TCAM256(New String(Original)), Item.Value))
+                Result.Add(New KeyValuePair(Of TCAM256, T)(New TCAM256(New String(Moved)), Item.Value))
             Next
             Return Result
         End Function
