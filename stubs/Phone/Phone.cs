@@ -1,7 +1,8 @@
 // Stands for the phone that hosts the app (its Android head and the platform under it): it starts the
 // app as the phone does at launch, renders web views without any network (a load ends when posted
 // work runs; the scripts injected into each view are kept), answers alerts with their first button,
-// shows the badge, and turns input lines into taps, pulls, the back button and the pages' bridge calls.
+// shows the badge, and turns input lines into taps, pulls, the back button, resuming the app and the
+// pages' bridge calls.
 using System;
 using System.Collections.Generic;
 using System.Linq;
@@ -38,7 +39,8 @@ namespace EVSAVIK.Phone
             Clipboard.ClipboardContentChanged += (s, e) => current.Log("clipboard: " + Clipboard.Text);
         }
 
-        Phone() { loop = new MainLoop(e => Log($"error: {e.GetType().Name}: {e.Message}")); }
+        // An error line names the innermost exception, the one that the app's code threw.
+        Phone() { loop = new MainLoop(e => { e = e.GetBaseException(); Log($"error: {e.GetType().Name}: {e.Message}"); }); }
 
         /// <summary>Launches the app: platform init, native actions, new App(), start and appearing.</summary>
         public static Phone Start()
@@ -97,6 +99,7 @@ namespace EVSAVIK.Phone
                 Tap(top.FindByName<View>(line == "tap left" ? "slLeft" : top is MainPage ? "slIcon" : "slRight"));
             else if (line == "pull") Pull(top is WebPage wp ? wp.PRL : MainPage.PRLS[MainPage.tab.SelectIndex]);
             else if (line == "back") { if (!App.MainPage.SendBackButtonPressed()) Log("back: leaves the app"); }
+            else if (line == "resume") App.SendResume();
             else FormsWebView.GlobalCallbacks["JSCallAPP"](line);
         }
 
@@ -139,10 +142,14 @@ namespace EVSAVIK.Phone
             }
             var wp = (WebPage)page;
             var right = wp.FindByName<Label>("lblRight");
+            // The right badge's text as BadgeView draws it (child 1 holds its circles and label).
+            var badge = wp.FindByName<StackLayout>("slRight").Children.OfType<BadgeView>().FirstOrDefault();
+            var badgeText = (badge?.Children[1] as AbsoluteLayout)?.Children.OfType<Label>().FirstOrDefault(l => l.IsVisible)?.Text;
             return $"WebPage \"{wp.PageTitle}\" web={wp.WEB.Source}"
                 + (wp.FindByName<Image>("Imgleft").IsVisible ? " back-image" : "")
                 + (right.IsVisible ? $" right-label=\"{right.Text}\"" : "")
                 + (wp.RightImageURL != null ? " right-image=" + wp.RightImageURL : "")
+                + (badgeText != null ? " right-badge=" + badgeText : "")
                 + (wp.PRL.IsPullToRefreshEnabled ? "" : " pull=off")
                 + (wp.PRL.IsRefreshing ? " refreshing" : "");
         }

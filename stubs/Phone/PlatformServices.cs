@@ -1,5 +1,6 @@
 // Stands for Xamarin.Forms' platform services on the phone (what Forms.Init sets up there): the main
-// thread, the platform's name, sizes, and the system resources that Application asks for.
+// thread, the platform's name, sizes, the app's isolated store, and the system resources that
+// Application asks for.
 using System;
 using System.IO;
 using System.Reflection;
@@ -29,7 +30,7 @@ namespace EVSAVIK.Phone
         public double GetNamedSize(NamedSize size, Type targetElementType, bool useOldSizes) => 14;
         public SizeRequest GetNativeSize(VisualElement view, double widthConstraint, double heightConstraint) => new SizeRequest(new Size(0, 0));
         public Task<Stream> GetStreamAsync(Uri uri, CancellationToken cancellationToken) => throw new NotSupportedException("no network on the phone stand-in");
-        public IIsolatedStorageFile GetUserStoreForApplication() => throw new NotSupportedException();
+        public IIsolatedStorageFile GetUserStoreForApplication() => new IsolatedStore();
         public void OpenUriAction(Uri uri) => open(uri.ToString());
         public void QuitApplication() { }
         public void StartTimer(TimeSpan interval, Func<bool> callback) { }
@@ -39,6 +40,26 @@ namespace EVSAVIK.Phone
             protected override void DisableTimer() { }
             protected override void EnableTimer() { }
         }
+    }
+
+    /// <summary>The app's isolated store: the folder IsolatedStorage inside the app's local storage
+    /// (EVSAVIK_STORAGE, as PCLStorage's stand-in reads it).</summary>
+    sealed class IsolatedStore : IIsolatedStorageFile
+    {
+        static string Full(string path)
+        {
+            string root = Environment.GetEnvironmentVariable("EVSAVIK_STORAGE");
+            if (string.IsNullOrEmpty(root)) root = Path.Combine(Path.GetTempPath(), "EVSAVIK-storage");
+            return Path.Combine(root, "IsolatedStorage", path);
+        }
+
+        public Task CreateDirectoryAsync(string path) { Directory.CreateDirectory(Full(path)); return Task.CompletedTask; }
+        public Task<bool> GetDirectoryExistsAsync(string path) => Task.FromResult(Directory.Exists(Full(path)));
+        public Task<bool> GetFileExistsAsync(string path) => Task.FromResult(File.Exists(Full(path)));
+        public Task<DateTimeOffset> GetLastWriteTimeAsync(string path) => Task.FromResult(new DateTimeOffset(File.GetLastWriteTime(Full(path))));
+        public Task<Stream> OpenFileAsync(string path, FileMode mode, FileAccess access) => OpenFileAsync(path, mode, access, FileShare.Read);
+        public Task<Stream> OpenFileAsync(string path, FileMode mode, FileAccess access, FileShare share)
+            => Task.FromResult<Stream>(new FileStream(Full(path), mode, access, share));
     }
 
     sealed class SystemResources : ISystemResourcesProvider
