@@ -156,6 +156,8 @@ namespace EVSAVIK
                 }
                 else
                 {
+                    // Init moved MemberIcon into the badge: it goes back to slIcon before the badge goes.
+                    this.slIcon.Children.Add(this.MemberIcon);
                     StackLayout parentView = (StackLayout)this.MemberIcon.Parent;
                     if (RightBadge != null)
                     {
