@@ -43,6 +43,33 @@ namespace EVSAVIK.Tests
         }
 
         [Fact]
+        public void ARightImageTapRunsItsScriptAndItsBadgeShowsItsText()
+        {
+            Start(out var feed);
+            string said = feed("ShowPageByClass({\"PageTitle\":\"图\",\"WebURL\":\"http://example.test/x.html\","
+                + "\"RightImageURL\":\"http://example.test/a.png\",\"RightImageJSCode\":\"img()\",\"RightImageBadgeText\":\"7\"})");
+            Assert.DoesNotContain("error", said);
+            Assert.Contains("right-image=http://example.test/a.png right-badge=7", said);
+            Assert.Contains("script WebPage \"图\": img()", feed("tap right"));
+            Assert.Contains("right-badge=N", feed("SetPageStruc({\"RightImageBadgeText\":\"12\"})"));
+            Assert.DoesNotContain("right-badge", feed("SetPageStruc({\"RightImageBadgeText\":\"0\"})"));
+        }
+
+        [Fact]
+        public void TheAvatarDotTurnsOnOffAndOnAgain()
+        {
+            var phone = Start(out var feed);
+            var slIcon = phone.MainPage.FindByName<StackLayout>("slIcon");
+            var icon = phone.MainPage.FindByName<Image>("MemberIcon");
+            feed("SetPageStruc({\"RightIsNew\":1}||1)");
+            Assert.Same(icon, Assert.IsType<BadgeView>(Assert.Single(slIcon.Children)).SourceView);
+            Assert.DoesNotContain("error", feed("SetPageStruc({\"RightIsNew\":0}||1)"));
+            Assert.Same(icon, Assert.Single(slIcon.Children));
+            feed("SetPageStruc({\"RightIsNew\":1}||1)");
+            Assert.Same(slIcon, icon.Parent.Parent);
+        }
+
+        [Fact]
         public void SetPropertyConvertsJsonValuesToThePropertyTypes()
         {
             var phone = Start(out var feed);
@@ -156,7 +183,7 @@ namespace EVSAVIK.Tests
         }
 
         [Fact]
-        public void APageLoadTellsThePositionOnlyWhenThereIsAFix()
+        public void APageLoadAndAResumeTellThePositionOnlyWhenThereIsAFix()
         {
             Environment.SetEnvironmentVariable("EVSAVIK_POSITION", null);
             var phone = Start(out var feed);
@@ -169,6 +196,7 @@ namespace EVSAVIK.Tests
                 feed("tap My");
                 var gcj = GPSConvert.TransformFromWGSToGCJ(new LatLng(39.9087, 116.3975));
                 Assert.Contains("var PhonePosition=" + Newtonsoft.Json.JsonConvert.SerializeObject(gcj), feed("ShowPage(a,/a.html)"));
+                Assert.Contains("script WebPage \"a\": var PhonePosition=" + Newtonsoft.Json.JsonConvert.SerializeObject(gcj), feed("resume"));
             }
             finally { Environment.SetEnvironmentVariable("EVSAVIK_POSITION", null); }
         }
