@@ -42,16 +42,10 @@ namespace EVSAVIK.Phone
         }
     }
 
-    /// <summary>The app's isolated store: the folder IsolatedStorage inside the app's local storage
-    /// (EVSAVIK_STORAGE, as PCLStorage's stand-in reads it).</summary>
+    /// <summary>The app's isolated store: the folder IsolatedStorage inside the app's local storage.</summary>
     sealed class IsolatedStore : IIsolatedStorageFile
     {
-        static string Full(string path)
-        {
-            string root = Environment.GetEnvironmentVariable("EVSAVIK_STORAGE");
-            if (string.IsNullOrEmpty(root)) root = Path.Combine(Path.GetTempPath(), "EVSAVIK-storage");
-            return Path.Combine(root, "IsolatedStorage", path);
-        }
+        static string Full(string path) => Path.Combine(PCLStorage.FileSystem.LocalStoragePath, "IsolatedStorage", path);
 
         public Task CreateDirectoryAsync(string path) { Directory.CreateDirectory(Full(path)); return Task.CompletedTask; }
         public Task<bool> GetDirectoryExistsAsync(string path) => Task.FromResult(Directory.Exists(Full(path)));

@@ -28,14 +28,22 @@ namespace PCLStorage
     {
         public static IFileSystem Current { get; } = new FileSystem();
 
-        public IFolder LocalStorage
+        /// <summary>The local storage's folder, which the phone stand-in's isolated store lies in too.</summary>
+        public static string LocalStoragePath
         {
             get
             {
                 string path = Environment.GetEnvironmentVariable("EVSAVIK_STORAGE");
-                if (string.IsNullOrEmpty(path)) path = Path.Combine(Path.GetTempPath(), "EVSAVIK-storage");
-                Directory.CreateDirectory(path);
-                return new Folder(path);
+                return string.IsNullOrEmpty(path) ? Path.Combine(Path.GetTempPath(), "EVSAVIK-storage") : path;
+            }
+        }
+
+        public IFolder LocalStorage
+        {
+            get
+            {
+                Directory.CreateDirectory(LocalStoragePath);
+                return new Folder(LocalStoragePath);
             }
         }
     }
