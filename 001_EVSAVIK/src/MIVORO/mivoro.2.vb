@@ -1024,7 +1024,7 @@ Partial Module MIVORO
                 Next
 
 
-                If OutputResults Then
+                If OutputResults And Not Output1 Is Nothing Then
                     'CHECK TO SEE IF THE RESULTS DIRECTORY IS MEANT FOR STD OUT.
                     Dim FileOutputName As String = ""
                     Dim temp2 As String() = Item.Name.Split("/\".ToCharArray)
@@ -1695,7 +1695,7 @@ Partial Module MIVORO
                 Next
 
 
-                If OutputData Then
+                If OutputData And Not Output_Classifier Is Nothing Then
                     'CHECK TO SEE IF THE RESULTS DIRECTORY IS MEANT FOR STD OUT.
                     Dim FileOutputName As String = ""
                     Dim temp2 As String() = Item.Name.Split("/\".ToCharArray)
@@ -1889,7 +1889,7 @@ Partial Module MIVORO
                 Next
 
 
-                If OutputData Then
+                If OutputData And Not Output_Classifier Is Nothing Then
                     'CHECK TO SEE IF THE RESULTS DIRECTORY IS MEANT FOR STD OUT.
                     Dim FileOutputName As String = ""
                     Dim temp2 As String() = Item.Name.Split("/\".ToCharArray)

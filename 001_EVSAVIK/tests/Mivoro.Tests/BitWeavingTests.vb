@@ -4,16 +4,19 @@ Public Class BitWeavingTests
         Dim H As New Harness
         H.Write("acl.txt", "sip,dport", "0:15,0:15", "1:6,3:12,1", "0:3,0:15,2", "8:15,4:4,1")
         H.Write("empty.txt", "sip", "0:15")
-        H.Run("BitSwapCluster", "file=@/acl.txt", "output=true", "results=@/out", "stats=@/s.csv", "tolorance=3")
-        Dim Row = H.Stats.Single
+        ' Each classifier gets its own output, though the smaller one comes first.
+        H.Run("BitSwapCluster", "file=@/empty.txt", "directory=@", "output=true", "results=@/out", "stats=@/s.csv", "tolorance=3")
+        Dim Row = H.Stats.Single(Function(R) R("Classifier").EndsWith("acl.txt"))
         Assert.Equal({"18", "1", "16"}, {Row("Rules.Expanded"), Row("PartialFirewalls"), Row("Rules.RR.SwappedAndClustered.RR")})
         Dim Input = H.Load("acl.txt"), Patterns = H.LoadTernary("out/acl.bitweaving.txt")
         Assert.Equal(16, Patterns.Count)
         For Each Packet In Harness.Packets(Input.Bounds)
             Assert.Equal(Harness.Decide(Input, Packet), Harness.DecideTernary(Patterns, Packet))
         Next
-        H.Run("BitSwapCluster", "file=@/empty.txt", "stats=@/s.csv")
-        Assert.Equal("0", H.Stats.Single()("Rules.SwappedAndClustered"))
+        Assert.All(H.Stats.Where(Function(R) R("Classifier").EndsWith("empty.txt")), Sub(R) Assert.Equal("0", R("Rules.SwappedAndClustered")))
+        ' Every row recovered: nothing is computed, so nothing is written.
+        H.Run("BitSwapCluster", "file=@/acl.txt", "output=true", "results=@/out", "stats=@/r.csv", "recover=@/s.csv")
+        Assert.Equal(Patterns, H.LoadTernary("out/acl.bitweaving.txt"))
     End Sub
 
     Private Shared Function Rules(Of T)(ParamArray Items() As Object) As List(Of KeyValuePair(Of TCAM256, T))

@@ -27,7 +27,7 @@ Public Class CommandLineTests
         H.Write("acl.txt", "sip,dport", "0:255,0:65535", "0:255,1:2,7", "0:4294967295,0:65535,3")
         H.Write("b.txt", "sip", "0:255", "0:255,9")
         ' Each classifier of a folder gets its own output, however small another's is.
-        H.Run("DE", "directory=@", "output=true", "results=@/out", "stats=@/s.csv")
+        H.Run("DE", "file=@/b.txt", "directory=@", "output=true", "results=@/out", "stats=@/s.csv")
         Assert.Equal("9", H.LoadTernary("out/b.de.txt").Single.Value.ToString)
         Dim Row = H.Stats.Single(Function(R) R("Classifier").EndsWith("acl.txt"))
         Assert.Equal("2", Row("Rules.original"))
@@ -36,6 +36,9 @@ Public Class CommandLineTests
         Dim Low As String = New String("0"c, 24) & New String("*"c, 8)
         Assert.Equal({Low & New String("0"c, 31) & "1", Low & New String("0"c, 30) & "10", New String("*"c, 32) & New String("0"c, 16) & New String("*"c, 16)}, Patterns.Select(Function(P) P.Key))
         Assert.Equal({7L, 7L, 3L}, Patterns.Select(Function(P) P.Value))
+        ' Every row recovered: nothing is computed, so nothing is written.
+        H.Run("DE", "file=@/acl.txt", "output=true", "results=@/out", "stats=@/r.csv", "recover=@/s.csv")
+        Assert.Equal(Patterns, H.LoadTernary("out/acl.de.txt"))
     End Sub
 
     <Fact>

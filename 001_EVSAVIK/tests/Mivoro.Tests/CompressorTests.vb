@@ -89,6 +89,9 @@ Public Class CompressorTests
         For Each Packet In Harness.Packets(Input.Bounds)
             Assert.Equal(Harness.Decide(Input, Packet), Harness.DecideTernary(Patterns, Packet))
         Next
+        ' Every row recovered: nothing is computed, so nothing is written.
+        H.Run("TRazor", "file=@/acl.txt", "output=true", "results=@/out", "stats=@/r.csv", "recover=@/s.csv")
+        Assert.Equal(Patterns, H.LoadTernary("out/acl.trazor.txt"))
     End Sub
 
     <Fact>
