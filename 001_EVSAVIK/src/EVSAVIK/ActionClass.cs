@@ -316,7 +316,7 @@ namespace EVSAVIK
 
         public static object SetWBAction(string sCode)
         {
-            string[] s = sCode.Split('=');
+            string[] s = sCode.Split(new[] { '=' }, 2);
             string FunctionName = s[0];
             string[] ss = s[1].Split("||".ToCharArray());
             string args = "";

@@ -130,9 +130,9 @@ namespace EVSAVIK.Tests
             Start(out var feed);
             Assert.Contains("alert: 标题 | 内容 | 好", feed("Msgbox(标题,内容,好)"));
             Assert.Contains("alert: 提示 | 你好 | 确定", feed("DisplayAlert(提示,你好,确定)"));
-            string said = feed("UpdateAppAlert(2.0,http://203.0.113.10/app.apk)");
+            string said = feed("UpdateAppAlert(2.0,http://203.0.113.10/app.apk?v=2)");
             Assert.Contains("[2.0]", said);
-            Assert.Contains("open: http://203.0.113.10/app.apk", said);
+            Assert.Contains("open: http://203.0.113.10/app.apk?v=2", said);
             Assert.Contains($"var CheckAppVersionTime='{DefineClass.CheckAppVersionTime:yyyy-MM-dd HH:mm:ss}';", said);
         }
 
