@@ -8,6 +8,8 @@ namespace PCLStorage
 {
     public enum CreationCollisionOption { GenerateUniqueName, ReplaceExisting, FailIfExists, OpenIfExists }
 
+    public enum ExistenceCheckResult { NotFound, FileExists, FolderExists }
+
     public interface IFileSystem { IFolder LocalStorage { get; } }
 
     public interface IFolder
@@ -16,6 +18,7 @@ namespace PCLStorage
         Task<IFolder> GetFolderAsync(string name);
         Task<IFile> CreateFileAsync(string desiredName, CreationCollisionOption option);
         Task<IFolder> CreateFolderAsync(string desiredName, CreationCollisionOption option);
+        Task<ExistenceCheckResult> CheckExistsAsync(string name);
     }
 
     public interface IFile
@@ -81,6 +84,13 @@ namespace PCLStorage
             if (Directory.Exists(p) && option == CreationCollisionOption.FailIfExists) throw new IOException(desiredName + " exists");
             Directory.CreateDirectory(p);
             return Task.FromResult<IFolder>(new Folder(p));
+        }
+
+        public Task<ExistenceCheckResult> CheckExistsAsync(string name)
+        {
+            string p = Path.Combine(path, name);
+            return Task.FromResult(File.Exists(p) ? ExistenceCheckResult.FileExists
+                : Directory.Exists(p) ? ExistenceCheckResult.FolderExists : ExistenceCheckResult.NotFound);
         }
     }
 

@@ -75,9 +75,10 @@ namespace EVSAVIK
         protected override async void OnStart()
 		{
 			// Login and SaveLogin read Config.xml from local storage: the shipped default goes there
-			// the first time, and WriteTextFile keeps a file that is already there.
-			using (var r = new System.IO.StreamReader(typeof(App).Assembly.GetManifestResourceStream("Config.xml")))
-				await PublicClass.WriteTextFile("Config.xml", r.ReadToEnd());
+			// the first time, and a file that is already there is kept.
+			if (await PCLStorage.FileSystem.Current.LocalStorage.CheckExistsAsync("Config.xml") == PCLStorage.ExistenceCheckResult.NotFound)
+				using (var r = new System.IO.StreamReader(typeof(App).Assembly.GetManifestResourceStream("Config.xml")))
+					await PublicClass.WriteTextFile("Config.xml", r.ReadToEnd());
 		}
 
 		protected override void OnSleep()

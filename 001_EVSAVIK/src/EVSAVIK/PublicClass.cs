@@ -54,7 +54,7 @@ namespace EVSAVIK
 				string filePath = Path.GetDirectoryName(sFile);
 				string fileName = Path.GetFileName(sFile);
 				IFolder folder = await pw.LocalStorage.GetFolderAsync(filePath);
-				IFile file = await folder.CreateFileAsync(fileName, CreationCollisionOption.FailIfExists);
+				IFile file = await folder.CreateFileAsync(fileName, CreationCollisionOption.ReplaceExisting);
 				await file.WriteAllTextAsync(sContext);
 			}
 			catch (Exception ex)

@@ -167,6 +167,8 @@ namespace EVSAVIK.Tests
             Assert.Equal(before, File.ReadAllText(Config));
             feed("SaveLogin(张三,pw,7)");
             Assert.Contains("script Home: DevicePersonLogin(\"张三\",\"pw\");", feed("Login()"));
+            // A new start keeps what was saved.
+            Assert.Contains("script Home: DevicePersonLogin(\"张三\",\"pw\");", Phone.Phone.Start().Feed("Login()"));
         }
 
         [Theory]
@@ -175,8 +177,8 @@ namespace EVSAVIK.Tests
         public void LoginExpiresDaysAfterTheSave(int days, bool expired)
         {
             Start(out var feed);
-            File.WriteAllText(Config, $"<Config><Person><MemberName>a</MemberName><LoginPassword>b</LoginPassword><Days>{days}</Days>"
-                + $"<SaveTime>{DateTime.Now.AddDays(-8):yyyy-MM-dd HH:mm:ss}</SaveTime></Person></Config>");
+            Assert.Null(PublicClass.WriteTextFile("Config.xml", $"<Config><Person><MemberName>a</MemberName><LoginPassword>b</LoginPassword><Days>{days}</Days>"
+                + $"<SaveTime>{DateTime.Now.AddDays(-8):yyyy-MM-dd HH:mm:ss}</SaveTime></Person></Config>").Result);
             string said = feed("Login()");
             Assert.Equal(expired, said.Contains("toast: 保存的信息已经过期"));
             Assert.Equal(!expired, said.Contains("DevicePersonLogin(\"a\",\"b\");"));
