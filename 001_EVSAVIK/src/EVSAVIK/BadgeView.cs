@@ -261,7 +261,7 @@ namespace EVSAVIK
                 // The inner circle is smaller by the border on each side, so with the 18x18
                 // default and a border of 1 it is 16x16 and the white ring shows 1 unit wide.
                 badgeFgCircle.WidthRequest = this.badgeSize.Width - this.badgeBorderWidth * 2;
-                badgeFgCircle.HeightRequest = this.badgeSize.Height - this.badgeBorderWidth * 2;
+                badgeFgCircle.HeightRequest = this.badgeSize.Width - this.badgeBorderWidth * 2;
 
               
               

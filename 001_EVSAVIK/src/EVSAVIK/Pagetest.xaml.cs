@@ -19,8 +19,7 @@ namespace EVSAVIK
 
         protected override void OnAppearing()
         {
-            // Init runs on every appearance, so each return to this page adds another icon and
-            // badge to slTitle.
+            // Init runs on every appearance and builds slTitle's icon and badge anew.
             Init();
         }
         public Pagetest()
@@ -29,6 +28,7 @@ namespace EVSAVIK
         }
         public void Init()
         {
+            this.slTitle.Children.Clear();
             Image i4 = new Image { Source = ImageSource.FromFile("fav.png"), WidthRequest = 50, HeightRequest = 50 };
             this.slTitle.Children.Add(i4);
 

@@ -39,7 +39,7 @@ namespace EVSAVIK
 			byte[] byStr = System.Text.Encoding.UTF8.GetBytes(str);
 			for (int i = 0; i < byStr.Length; i++)
 			{
-				strBuilder.Append("%" + Convert.ToString(byStr[i], 16));
+				strBuilder.Append("%" + byStr[i].ToString("x2"));
 			}
 
 			return (strBuilder.ToString());

@@ -51,23 +51,18 @@ namespace EVSAVIK
 
         protected virtual void OnTabItemClickEvent(TabEventArgs e)
         {
-            if (TabItemClickEvent !=null)
+            // Only the first tab not using the inactive style is reset, which relies on at
+            // most one tab being active at a time.
+            foreach (var item in TabItems.Values)
             {
-                // Only the first tab not using the inactive style is reset, which relies on at
-                // most one tab being active at a time. This reset runs only when a handler is
-                // subscribed.
-                foreach (var item in TabItems.Values)
+                // Assumes every tab has a Label, an Icon and icon files; a tab built without
+                // text or icons throws here.
+                if (item.Label.Style != NotActive)
                 {
-                    // Assumes every tab has a Label, an Icon and icon files; a tab built without
-                    // text or icons throws here.
-                    if (item.Label.Style != NotActive)
-                    {
-                        item.Label.Style = NotActive;
-                        item.Icon.Source = ImageSource.FromFile(item.iconsFile.NotActiveFile);
-                        break;
-                    }
+                    item.Label.Style = NotActive;
+                    item.Icon.Source = ImageSource.FromFile(item.iconsFile.NotActiveFile);
+                    break;
                 }
-               
             }
             // Style is compared by reference with the instances read from the application
             // resources.

@@ -22,6 +22,7 @@ namespace MIVORO.app_Code
                 //下面这个是设置了10分钟定位一次，用这个方法就不用长久的开发定位器了
                 if (PositionTime.AddSeconds(DefineClass.RePositionTimeSec) > DateTime.Now) return;
                 var position = await locator.GetPositionAsync(StartTime, null, true);
+                if (position == null) return;
                 Task tk = new Task(() =>
                   {
                       DefineClass.MapPosition = GPSConvert.TransformFromWGSToGCJ(new LatLng(position.Latitude, position.Longitude));
