@@ -68,7 +68,7 @@ Partial Module MIVORO
             'Run Constraints.            
             Dim UseRR As Boolean = False
             Output_Meta.Add("Rules.Original", Item.Rules.Count)
-            Output_Meta.Add("Rules.Compressor", CType(CompressorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.IInterval), Object))).Count)
+            Output_Meta.Add("Rules.Compressor", CompressorResults.Rules.Count)
             Output_Meta.Add("Rules.Compressor.RR", RR_Output.Count)
             Output_Meta.Add("Rules.RR", OptionRules.Count)
 
@@ -385,8 +385,8 @@ Partial Module MIVORO
             ' first call for this name.
             Output_Meta.Add("Rules.Original.AL", Memory(Item.Name & ":ALO"))
             If Not CompressorResults Is Nothing Then
-                Output_Meta.Add("Rules.Compressor", CType(CompressorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.IInterval), Object))).Count)
-                Output_Meta.Add("Rules.Compressor.AL", Metered_RR.Average_Uniform_Lookup_Time(CType(CompressorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.IInterval), Object)))))
+                Output_Meta.Add("Rules.Compressor", CompressorResults.Rules.Count)
+                Output_Meta.Add("Rules.Compressor.AL", Metered_RR.Average_Uniform_Lookup_Time(CompressorResults.Rules))
             Else
                 ' With the compressor skipped, the count is reported as the RR count plus one. A
                 ' later run that reads this CSV back through "hint" then sees Rules.Compressor >=
@@ -874,7 +874,7 @@ Partial Module MIVORO
                 Dim CompressorRRStart As Long = Now.Ticks
                 ' Redundancy removal here works on 64-bit ternary entries and uses the same
                 ' permutation as the diagram.
-                RR_Output = Metered_RR.Remove64(CType(CompressorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.TCAM64), Object))), False, Permutation)
+                RR_Output = Metered_RR.Remove64(CompressorResults.Rules, False, Permutation)
                 Dim RREnd As Long = Now.Ticks
 
 
@@ -888,7 +888,7 @@ Partial Module MIVORO
 
 
                 OutputData.Add("Rules.Original", Item.Rules.Count)
-                OutputData.Add("Rules.TRazor", CType(CompressorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.TCAM64), Object))).Count)
+                OutputData.Add("Rules.TRazor", CompressorResults.Rules.Count)
                 OutputData.Add("Rules.TRazor.RR", RR_Output.Count)
 
                 OutputData.Add("Time.ns.FDD.Build", (FDDCompressStart - FDDBuildStart) * 100)
@@ -1116,7 +1116,7 @@ Partial Module MIVORO
                 ' With iRR, redundancy removal is skipped, so Time.ns.Razor.RR then measures
                 ' almost nothing.
                 If Not iRR Then
-                    RR_Output = Metered_RR.Remove(CType(RazorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.IInterval), Object))), False, Permutation, False, False)
+                    RR_Output = Metered_RR.Remove(RazorResults.Rules, False, Permutation, False, False)
                 Else
                     RR_Output = RazorResults.Rules
                 End If
@@ -1127,7 +1127,7 @@ Partial Module MIVORO
             'Provide the basic information
             OutputData.Add("Rules.Original", Item.Rules.Count)
             If Not RazorResults Is Nothing Then
-                OutputData.Add("Rules.Razor", CType(RazorResults.Rules, List(Of KeyValuePair(Of List(Of PacketClassification.Experimental.IInterval), Object))).Count)
+                OutputData.Add("Rules.Razor", RazorResults.Rules.Count)
                 OutputData.Add("Rules.Razor.RR", RR_Output.Count)
             Else
                 OutputData.Add("Rules.Razor", ExpandedSize)
@@ -1509,7 +1509,7 @@ Partial Module MIVORO
             'Phrase 5:  run redundancy removal on the output, record the size of the output and the time taken to run it.
             Dim RRStart As Long = Now.Ticks
             ' CByte throws if the classifier has more than 255 fields.
-            Output = CType(RedundancyRemoval.RRClass.Remove256(Output, 32, CByte(Item.Bounds.Count), False, Permutation), List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)))
+            Output = RedundancyRemoval.RRClass.Remove256(Output, 32, CByte(Item.Bounds.Count), False, Permutation)
             Dim RREnd As Long = Now.Ticks
             Output_Dict.Add("Rules.SwappedAndClustered.RR", Output.Count)
             Output_Dict.Add("Time.SwappedAndClustered.RR.ns", (RREnd - RRStart) * 100)
@@ -1573,7 +1573,7 @@ Partial Module MIVORO
 
             'Phrase 5:  run redundancy removal on the output, record the size of the output and the time taken to run it.
             RRStart = Now.Ticks
-            Output = CType(RedundancyRemoval.RRClass.Remove256(Output, 32, CByte(Item.Bounds.Count), False, Permutation), List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)))
+            Output = RedundancyRemoval.RRClass.Remove256(Output, 32, CByte(Item.Bounds.Count), False, Permutation)
             RREnd = Now.Ticks
             Output_Dict.Add("Rules.RR.SwappedAndClustered.RR", Output.Count)
             Output_Dict.Add("Time.RR.SwappedAndClustered.RR.ns", (RREnd - RRStart) * 100)
