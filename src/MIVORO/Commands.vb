@@ -1158,24 +1158,20 @@ Partial Module MIVORO
                         RazorOutput256.Add(New KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)(New PacketClassification.Experimental.TCAM256(temp.ToString), temp2))
                     Next
                 Next
-                ' Now() is read twice around the constructor, so the bit-weave time includes only
-                ' the construction of the weaver.
-                Dim Encoding As Date = Now()
-                Dim StartTime As Long = Encoding.Ticks
+                ' The clock is read just before and after the constructor, so the bit-weave time
+                ' includes only the construction of the weaver.
+                Dim StartTime As Long = Now.Ticks
                 Dim MajorChain As New PacketClassification.Experimental.OnlineBitWeaver(Of Rule)(RazorOutput256)
-                Encoding = Now()
-                Dim EndTime1 As Long = Encoding.Ticks
+                Dim EndTime1 As Long = Now.Ticks
                 OutputData.Add("Time.Razor.RR.BitWeave.ns", (EndTime1 - StartTime) * 100)
                 OutputData.Add("Rules.Razor.RR.BitWeave", MajorChain.Rules.Count)
 
                 'PER FORM RR ON THIS CLASSIFIER.
-                Encoding = Now()
-                StartTime = Encoding.Ticks
+                StartTime = Now.Ticks
                 ' The rule list of the bit weaver is reduced with the shared RR instance. Only its
                 ' size and time are recorded.
                 Dim MajorChain2 As List(Of KeyValuePair(Of PacketClassification.Experimental.TCAM256, Rule)) = RedundancyRemoval.RRClass.Remove(MajorChain.Rules, False, Permutation, False, False)
-                Encoding = Now()
-                EndTime1 = Encoding.Ticks
+                EndTime1 = Now.Ticks
                 OutputData.Add("Time.Razor.RR.BitWeave.RR.ns", (EndTime1 - StartTime) * 100)
                 OutputData.Add("Rules.Razor.RR.BitWeave.RR", MajorChain2.Count)
             Else
