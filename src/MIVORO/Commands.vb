@@ -1607,29 +1607,28 @@ Partial Module MIVORO
 
             'Verbose Flag
             Dim verbose As Boolean = False
-            Dim verbose_string As String = ""
             If Parse.TryGetValue("verbose", str) Then
                 verbose = Boolean.Parse(str)
             End If
 
             'get the Incr
-            If Parse.TryGetValue("incr", verbose_string) Then
-                Incr = Boolean.Parse(verbose_string)
+            If Parse.TryGetValue("incr", str) Then
+                Incr = Boolean.Parse(str)
             End If
 
-            If Parse.TryGetValue("recover", verbose_string) Then
-                Stats_Output = Read_CSV_From_File(verbose_string)
+            If Parse.TryGetValue("recover", str) Then
+                Stats_Output = Read_CSV_From_File(str)
             End If
 
             'Get the output flag
             Dim OutputData As Boolean = False
-            If Parse.TryGetValue("output", verbose_string) Then
-                OutputData = Boolean.Parse(verbose_string)
+            If Parse.TryGetValue("output", str) Then
+                OutputData = Boolean.Parse(str)
             End If
 
             Dim OutputDir As String = ""
-            If Parse.TryGetValue("results", verbose_string) Then
-                OutputDir = verbose_string
+            If Parse.TryGetValue("results", str) Then
+                OutputDir = str
             End If
 
             'Initialize the output register
@@ -1803,29 +1802,28 @@ Partial Module MIVORO
 
             'Verbose Flag
             Dim verbose As Boolean = False
-            Dim verbose_string As String = ""
             If Parse.TryGetValue("verbose", str) Then
                 verbose = Boolean.Parse(str)
             End If
 
             'get the Incr
-            If Parse.TryGetValue("incr", verbose_string) Then
-                Incr = Boolean.Parse(verbose_string)
+            If Parse.TryGetValue("incr", str) Then
+                Incr = Boolean.Parse(str)
             End If
 
-            If Parse.TryGetValue("recover", verbose_string) Then
-                Stats_Output = Read_CSV_From_File(verbose_string)
+            If Parse.TryGetValue("recover", str) Then
+                Stats_Output = Read_CSV_From_File(str)
             End If
 
             'Get the output flag
             Dim OutputData As Boolean = False
-            If Parse.TryGetValue("output", verbose_string) Then
-                OutputData = Boolean.Parse(verbose_string)
+            If Parse.TryGetValue("output", str) Then
+                OutputData = Boolean.Parse(str)
             End If
 
             Dim OutputDir As String = ""
-            If Parse.TryGetValue("results", verbose_string) Then
-                OutputDir = verbose_string
+            If Parse.TryGetValue("results", str) Then
+                OutputDir = str
             End If
 
             'Initialize the output register
