@@ -18,10 +18,10 @@ namespace MIVORO.app_Code
 
                 locator.DesiredAccuracy = 100;
 
-                System.TimeSpan StartTime = TimeSpan.FromSeconds(1);
+                TimeSpan Timeout = TimeSpan.FromSeconds(1);
                 //下面这个是设置了10分钟定位一次，用这个方法就不用长久的开发定位器了
                 if (PositionTime.AddSeconds(DefineClass.RePositionTimeSec) > DateTime.Now) return;
-                var position = await locator.GetPositionAsync(StartTime, null, true);
+                var position = await locator.GetPositionAsync(Timeout, null, true);
                 if (position == null) return;
                 Task tk = new Task(() =>
                   {
