@@ -294,9 +294,8 @@ namespace EVSAVIK
             sActionCode =WebUtility.UrlDecode(sActionCode);
             int i = sActionCode.IndexOf("(");
             string FunctionName = sActionCode.Substring(0, i);
-            string ss = sActionCode.Substring(i + 1);
             List<object> objectList = new List<object>();
-            string Argstr = ss;
+            string Argstr = sActionCode.Substring(i + 1);
             i = Argstr.LastIndexOf(")");
             if (i >= 0) Argstr = Argstr.Substring(0, i);
             string Separator = ",";
@@ -306,10 +305,10 @@ namespace EVSAVIK
             {
                 if (string.IsNullOrEmpty(A)) continue;
                 // Kept as text: RunMethod makes numbers of the arguments that number parameters take.
-                objectList.Add((object)A);
+                objectList.Add(A);
             }
             if (o == null)
-            { o = new ActionClass(); ; }
+            { o = new ActionClass(); }
             return StringToObject.RunMethod(o, FunctionName, objectList);
         }
 
