@@ -8,7 +8,7 @@ using Xunit;
 
 namespace EVSAVIK.Tests
 {
-    /// <summary>Each job as a line that the visible page sends through the bridge.</summary>
+    /// <summary>The bridge calls that the visible page sends, each as the line the phone reads.</summary>
     public class BridgeTests
     {
         static Phone.Phone Start(out Func<string, string> feed)
